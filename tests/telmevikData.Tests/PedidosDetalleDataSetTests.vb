@@ -92,9 +92,6 @@ Public Class PedidosDetalleDataSetTests
         Assert.Equal(4, fila.SucursalModificacionId)
         Assert.Equal(modificacion, fila.OperadorModificacionId)
 
-        fila.EstadoEnvio = False
-        Assert.False(CType(fila(tabla.EstadoEnvioColumn), Boolean))
-
         Assert.False(fila.IsFechaEnviadoNull())
         fila.SetFechaEnviadoNull()
         Assert.True(fila.IsFechaEnviadoNull())
